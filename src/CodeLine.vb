@@ -148,8 +148,9 @@ Public Class CodeLine
     End Function
 
     ''' <summary>
-    ''' Resets the kind flags and the referenced equates so a recompile keeps no state from the
-    ''' previous text. On success mCodeLine is rewritten into the aligned listing form.
+    ''' Resets the kind flags, the error, hex code, comment and the referenced equates so a
+    ''' recompile keeps no state from the previous text. On success mCodeLine is rewritten into the
+    ''' aligned listing form.
     ''' </summary>
     Public Function CompileLine() As Boolean
 
@@ -163,6 +164,9 @@ Public Class CodeLine
         mIsOrigin = False
         mIsImplied = False
         mIsComment = False
+        mErrorMessage = ""
+        mHexCode = ""
+        mComment = ""
         Dim OPcode As String
 
         If Address <> -1 Then mIntLineAddress = Parent.RequestLineAddress(Me)
@@ -639,7 +643,7 @@ Public Class CodeLine
                                     ' Strips "(" and ",X)" around the zero-page pointer.
                                     If ParseAddressFormula(mAddress.Substring(1, mAddress.Length - 4), Address) Then
                                         If Address <= 255 Then
-                                            mHexCode = objOPC.Indirect_X.OpCode & " " & Hex2(Address) & "00"
+                                            mHexCode = objOPC.Indirect_X.OpCode & " " & Hex2(Address)
                                             Exit For
                                         Else
                                             mErrorMessage = "Indirect X mAddress must be zero page (<255)"
