@@ -28,6 +28,7 @@ Partial Class frmMain
         Me.mnuFileOpen = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuFileSave = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuEdit = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuEditUndo = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuEditInsertLine = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuEditFindReplace = New System.Windows.Forms.ToolStripMenuItem()
         Me.dgvCode = New System.Windows.Forms.DataGridView()
@@ -35,8 +36,11 @@ Partial Class frmMain
         Me.colCode = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colHex = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colError = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.stsMain = New System.Windows.Forms.StatusStrip()
+        Me.lblHelp = New System.Windows.Forms.ToolStripStatusLabel()
         Me.mnuMain.SuspendLayout()
         CType(Me.dgvCode, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.stsMain.SuspendLayout()
         Me.SuspendLayout()
         '
         'mnuMain
@@ -70,9 +74,15 @@ Partial Class frmMain
         '
         'mnuEdit
         '
-        Me.mnuEdit.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuEditInsertLine, Me.mnuEditFindReplace})
+        Me.mnuEdit.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuEditUndo, Me.mnuEditInsertLine, Me.mnuEditFindReplace})
         Me.mnuEdit.Name = "mnuEdit"
         Me.mnuEdit.Text = "&Edit"
+        '
+        'mnuEditUndo
+        '
+        Me.mnuEditUndo.Name = "mnuEditUndo"
+        Me.mnuEditUndo.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.Z), System.Windows.Forms.Keys)
+        Me.mnuEditUndo.Text = "&Undo"
         '
         'mnuEditInsertLine
         '
@@ -90,7 +100,7 @@ Partial Class frmMain
         Me.dgvCode.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgvCode.Location = New System.Drawing.Point(0, 24)
         Me.dgvCode.Name = "dgvCode"
-        Me.dgvCode.Size = New System.Drawing.Size(984, 537)
+        Me.dgvCode.Size = New System.Drawing.Size(984, 515)
         Me.dgvCode.TabIndex = 1
         '
         'colAddress
@@ -122,12 +132,26 @@ Partial Class frmMain
         Me.colError.ReadOnly = True
         Me.colError.Width = 240
         '
+        'stsMain
+        '
+        Me.stsMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.lblHelp})
+        Me.stsMain.Location = New System.Drawing.Point(0, 539)
+        Me.stsMain.Name = "stsMain"
+        Me.stsMain.Size = New System.Drawing.Size(984, 22)
+        Me.stsMain.TabIndex = 2
+        '
+        'lblHelp
+        '
+        Me.lblHelp.Name = "lblHelp"
+        Me.lblHelp.Size = New System.Drawing.Size(0, 17)
+        '
         'frmMain
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(984, 561)
         Me.Controls.Add(Me.dgvCode)
+        Me.Controls.Add(Me.stsMain)
         Me.Controls.Add(Me.mnuMain)
         Me.MainMenuStrip = Me.mnuMain
         Me.Name = "frmMain"
@@ -135,6 +159,8 @@ Partial Class frmMain
         Me.mnuMain.ResumeLayout(False)
         Me.mnuMain.PerformLayout()
         CType(Me.dgvCode, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.stsMain.ResumeLayout(False)
+        Me.stsMain.PerformLayout()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -145,6 +171,7 @@ Partial Class frmMain
     Friend WithEvents mnuFileOpen As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuFileSave As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuEdit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEditUndo As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuEditInsertLine As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuEditFindReplace As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents dgvCode As System.Windows.Forms.DataGridView
@@ -152,4 +179,6 @@ Partial Class frmMain
     Friend WithEvents colCode As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colHex As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colError As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents stsMain As System.Windows.Forms.StatusStrip
+    Friend WithEvents lblHelp As System.Windows.Forms.ToolStripStatusLabel
 End Class

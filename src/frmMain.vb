@@ -15,6 +15,9 @@ Public Class frmMain
     ' Set while the grid is filled from Lines, so that its events are not taken as edits.
     Dim Updating As Boolean
 
+    ' Every change to a line's code keeps the row as it was; Undo takes back the newest.
+    Dim UndoList As New List(Of clsUndo)
+
     Private Sub dgvCode_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles dgvCode.CellValueChanged
         ' Under Mono the new row at the bottom gets its text before it is a line's row: UserAddedRow
         ' takes the text then.
@@ -43,13 +46,47 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Sets the code of the line at Row; the new row at the bottom gets a line first.
+    ''' Keeps the row for an undo and sets the code of its line; the new row at the bottom gets a
+    ''' line first.
     ''' </summary>
     Private Sub SetLineCode(Row As Integer, Code As String)
         Do While Lines.Count <= Row
             Lines.Add(New CodeLine)
         Loop
-        Lines(Row).CodeLine = Code
+        Dim Line As CodeLine = Lines(Row)
+        UndoList.Add(New clsUndo With {.Address = dgvCode(colAddress.Index, Row).Value & "", .Code = Line.CodeLine, .HexCode = Line.HexCode,
+                                       .ErrorMessage = Line.CompileError, .LineNumber = Row, .TopLine = dgvCode.FirstDisplayedScrollingRowIndex})
+        Line.CodeLine = Code
+    End Sub
+
+    Private Sub mnuEditUndo_Click(sender As System.Object, e As System.EventArgs) Handles mnuEditUndo.Click
+        If UndoList.Count = 0 Then Exit Sub
+        Dim Undo As clsUndo = UndoList(UndoList.Count - 1)
+        UndoList.RemoveAt(UndoList.Count - 1)
+        ' A line deleted since has nothing to take back.
+        If Undo.LineNumber < Lines.Count Then Lines(Undo.LineNumber).CodeLine = Undo.Code
+        CompileProgram()
+        If Undo.TopLine >= 0 And Undo.TopLine < dgvCode.Rows.Count Then dgvCode.FirstDisplayedScrollingRowIndex = Undo.TopLine
+    End Sub
+
+    Private Sub dgvCode_CurrentCellChanged(sender As Object, e As EventArgs) Handles dgvCode.CurrentCellChanged
+        ShowHelp()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected line's instruction and its help in the status bar. As in CodeLine, a line
+    ''' that does not start with a space starts with a label.
+    ''' </summary>
+    Private Sub ShowHelp()
+        Dim Row As Integer = dgvCode.CurrentCellAddress.Y
+        lblHelp.Text = ""
+        If Row < 0 Or Row >= Lines.Count Then Exit Sub
+        Dim Code As String = Lines(Row).CodeLine
+        Dim Words() As String = Split(Code & ";", ";")(0).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim Index As Integer = IIf(Code.StartsWith(" "), 0, 1)
+        If Words.Length <= Index Then Exit Sub
+        Dim OpCode As clsOpCode = Lines.OpCodes.Find(Function(Op) Op.Mnemonic = Words(Index).ToUpper)
+        If OpCode IsNot Nothing Then lblHelp.Text = OpCode.Mnemonic & ": " & OpCode.Help
     End Sub
 
     ''' <summary>
@@ -86,10 +123,12 @@ Public Class frmMain
             End With
         Next
         Updating = False
+        ShowHelp()
     End Sub
 
     Private Sub mnuFileNew_Click(sender As System.Object, e As System.EventArgs) Handles mnuFileNew.Click
         Lines.Clear()
+        UndoList.Clear()
         FileName = ""
         CompileProgram()
     End Sub
@@ -105,6 +144,7 @@ Public Class frmMain
     ''' </summary>
     Friend Sub OpenFile(Path As String)
         Lines.Clear()
+        UndoList.Clear()
         For Each Text As String In IO.File.ReadAllLines(Path)
             Lines.Add(New CodeLine With {.CodeLine = Text})
         Next

@@ -144,4 +144,47 @@ Public Class MainWindowTests
         Assert.Empty(Find.cboFind.Items)
     End Sub
 
+    <Fact>
+    Public Sub UndoGivesTheEditedRowBackAndScrollsBack()
+        Dim Source As New List(Of String) From {"      *= $0600"}
+        For Line As Integer = 1 To 60
+            Source.Add("      LDA #" & Line)
+        Next
+        Load(Source.ToArray)
+        Dim Before As String() = Rows()
+        Main.dgvCode.FirstDisplayedScrollingRowIndex = 40
+        Type(45, "      LDA $1234 ; absolute")
+        Assert.Equal("0658|                    LDA $1234                ; absolute|AD 34 12|", Rows()(45))
+        Assert.Equal("065B", Main.dgvCode(0, 46).Value)
+        Main.dgvCode.FirstDisplayedScrollingRowIndex = 0
+        Main.mnuEditUndo.PerformClick()
+        Assert.Equal(Before, Rows())
+        Assert.Equal(40, Main.dgvCode.FirstDisplayedScrollingRowIndex)
+
+        ' With nothing left to undo, Undo does nothing.
+        Main.mnuEditUndo.PerformClick()
+        Assert.Equal(Before, Rows())
+    End Sub
+
+    <Fact>
+    Public Sub ReplaceAllChangesAreUndoneOneAtATime()
+        Load("      *= $0600", "      LDA #$01", "      STA $80", "      LDA #$01")
+        Assert.Equal(2, Main.ReplaceAll("#$01", "#$7F", True))
+        Main.mnuEditUndo.PerformClick()
+        Assert.Equal({"A9 7F", "A9 01"}, {Hex(1), Hex(3)})
+        Main.mnuEditUndo.PerformClick()
+        Assert.Equal({"A9 01", "A9 01"}, {Hex(1), Hex(3)})
+    End Sub
+
+    <Fact>
+    Public Sub StatusBarShowsTheSelectedInstructionsHelp()
+        Load("; a comment", "      *= $0600", "LOOP  LDX #$01 ; count", "      lda LOOP")
+        Main.dgvCode.CurrentCell = Main.dgvCode(1, 2)
+        Assert.Equal("LDX: Load X register with an immediate value or from a memory location", Main.lblHelp.Text)
+        Main.dgvCode.CurrentCell = Main.dgvCode(1, 3)
+        Assert.Equal("LDA: Load accumulator with an immediate value or from a memory location", Main.lblHelp.Text)
+        Main.dgvCode.CurrentCell = Main.dgvCode(1, 0)
+        Assert.Equal("", Main.lblHelp.Text)
+    End Sub
+
 End Class
