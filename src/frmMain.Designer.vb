@@ -27,6 +27,7 @@ Partial Class frmMain
         Me.mnuFileNew = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuFileOpen = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuFileSave = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuFileLoadEquates = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuEdit = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuEditUndo = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuEditInsertLine = New System.Windows.Forms.ToolStripMenuItem()
@@ -53,7 +54,7 @@ Partial Class frmMain
         '
         'mnuFile
         '
-        Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFileNew, Me.mnuFileOpen, Me.mnuFileSave})
+        Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFileNew, Me.mnuFileOpen, Me.mnuFileSave, Me.mnuFileLoadEquates})
         Me.mnuFile.Name = "mnuFile"
         Me.mnuFile.Text = "&File"
         '
@@ -71,6 +72,11 @@ Partial Class frmMain
         '
         Me.mnuFileSave.Name = "mnuFileSave"
         Me.mnuFileSave.Text = "&Save"
+        '
+        'mnuFileLoadEquates
+        '
+        Me.mnuFileLoadEquates.Name = "mnuFileLoadEquates"
+        Me.mnuFileLoadEquates.Text = "Load &Equates..."
         '
         'mnuEdit
         '
@@ -170,6 +176,7 @@ Partial Class frmMain
     Friend WithEvents mnuFileNew As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuFileOpen As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuFileSave As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuFileLoadEquates As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuEdit As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuEditUndo As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuEditInsertLine As System.Windows.Forms.ToolStripMenuItem

@@ -174,6 +174,31 @@ Public Class frmMain
         FileName = Path
     End Sub
 
+    Private Sub mnuFileLoadEquates_Click(sender As System.Object, e As System.EventArgs) Handles mnuFileLoadEquates.Click
+        Using dlgOpen As New OpenFileDialog
+            If dlgOpen.ShowDialog() = DialogResult.OK Then LoadEquates(dlgOpen.FileName)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Reads a file of equate lines (NAME = value) into Lines.Equates, each replacing one of the
+    ''' same name; other lines are passed over. Then the program is compiled again.
+    ''' </summary>
+    Friend Sub LoadEquates(Path As String)
+        ' Each line is compiled apart from the program, so that neither its labels nor the equates
+        ' already loaded count as taken names.
+        Dim Scratch As New CodeLineCollection
+        For Each Text As String In IO.File.ReadAllLines(Path)
+            Dim Line As New CodeLine With {.CodeLine = Text, .Parent = Scratch}
+            If Line.CompileLine() AndAlso Line.IsEquate Then
+                Lines.Equates.RemoveAll(Function(Equate) Equate.Name = Line.Lable)
+                Lines.Equates.Add(New clsEquate With {.Name = Line.Lable, .Address = Hex(Line.LineAddress), .Source = IO.Path.GetFileName(Path)})
+                Lines.UpdateLinesThatReference(Line.Lable)
+            End If
+        Next
+        CompileProgram()
+    End Sub
+
     Private Sub mnuEditInsertLine_Click(sender As System.Object, e As System.EventArgs) Handles mnuEditInsertLine.Click
         Dim Row As Integer = dgvCode.CurrentCellAddress.Y
         ' Before takes the Collection's 1-based position; with no line selected the line goes last.

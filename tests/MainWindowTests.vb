@@ -187,4 +187,20 @@ Public Class MainWindowTests
         Assert.Equal("", Main.lblHelp.Text)
     End Sub
 
+    <Fact>
+    Public Sub LoadedEquatesGiveTheirValuesAndTakeTheirNames()
+        Load("      *= $0600", "      LDA SAVMSC", "      STA CONSOL", "RTCLOK NOP")
+        Assert.Equal("mAddress error", Main.dgvCode(3, 1).Value)
+        Dim Equates As String = TempFile("SAVMSC = $58 ; screen", "; comment", "CONSOL = $D000 + $1A", "RTCLOK = $12", "      *= $0600")
+        Main.LoadEquates(Equates)
+        Assert.Equal({"0600|                    LDA SAVMSC|A5 58|",
+                      "0602|                    STA CONSOL|8D 1A D0|",
+                      "0605|RTCLOK              NOP||'RTCLOK' Already exists: Defined as {12} in file: " & IO.Path.GetFileName(Equates)}, Rows().Skip(1))
+
+        ' Loading again with a new value replaces the equate.
+        IO.File.WriteAllLines(Equates, {"SAVMSC = $0280"})
+        Main.LoadEquates(Equates)
+        Assert.Equal({"AD 80 02", "0603"}, {Hex(1), Main.dgvCode(0, 2).Value})
+    End Sub
+
 End Class
