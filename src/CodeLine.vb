@@ -375,7 +375,8 @@ Public Class CodeLine
                                     Else
                                         VString = 1
                                         ' Finds where an unquoted item ends, at the next comma or
-                                        ' at the end of the operand.
+                                        ' at the end of the operand; VString is its length, without
+                                        ' the comma.
                                         Do While mAddress.Substring(p1 + VString - 1, 1) <> ","
                                             VString += 1
                                             If p1 + VString > mAddress.Length Then
@@ -383,6 +384,7 @@ Public Class CodeLine
                                                 Exit Do
                                             End If
                                         Loop
+                                        If mAddress.Substring(p1 + VString - 1, 1) = "," Then VString -= 1
                                         '
                                         ' Process the string/value
                                         '
@@ -391,14 +393,14 @@ Public Class CodeLine
                                             If Address <= 255 Then
                                                 HexCode += Hex2((Address - ValueOffset) And &HFF) & " "
                                             Else
-                                                mErrorMessage = mAddress.Substring(p1, VString - 1) & " is not a legal BYTE value:" & vbCrLf & "The byte value must be beween 0 and 255)"
+                                                mErrorMessage = mAddress.Substring(p1, VString) & " is not a legal BYTE value:" & vbCrLf & "The byte value must be beween 0 and 255)"
                                                 Return False
                                             End If
                                         Else
-                                            mErrorMessage = mAddress.Substring(p1, VString - 1) & " is not a legal BYTE definition"
+                                            mErrorMessage = mAddress.Substring(p1, VString) & " is not a legal BYTE definition"
                                             Return False
                                         End If
-                                        p1 += VString                 ' offset for the comma
+                                        p1 += VString                 ' on to the comma, which Next passes
                                     End If
                                 Next
                             Else

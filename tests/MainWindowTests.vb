@@ -207,8 +207,8 @@ Public Class MainWindowTests
     Public Sub DirectivesAndAddressingModes()
         Load("PTR = $80", "      *= $0600", "      LDA PTR", "      LDA PTR,X", "      LDA $1234,Y", "      LDA (PTR),Y",
              "      ASL A", "      .WORD $1234,DATA", "      .STRING ""HI""", "      .XBYTE X.X....X", "      .DSPACE 2",
-             "      .SBYTE ""A "",65", "DATA  .BYTE 1,$FF,~101")
-        Assert.Equal({"A5 80", "BD 80 00", "B9 34 12", "B1 80", "0A", "34 12 17 06", "48 49", "A1", "00 00", "21 00 21", "01 FF 05"},
+             "      .SBYTE ""A "",65", "DATA  .BYTE ""A"",PTR,~101", "      .BYTE 1,$FF")
+        Assert.Equal({"A5 80", "BD 80 00", "B9 34 12", "B1 80", "0A", "34 12 17 06", "48 49", "A1", "00 00", "21 00 21", "41 80 05", "01 FF"},
                      Rows().Skip(2).Select(Function(Row) Row.Split("|"c)(2)))
         Assert.Equal("0617", Main.dgvCode(0, 12).Value)
     End Sub
