@@ -46,6 +46,14 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub TheProgramStartsAndKeepsItsMainWindowOpen()
+        Using Program As Diagnostics.Process = Diagnostics.Process.Start("mono", """" & GetType(frmMain).Assembly.Location & """")
+            Assert.False(Program.WaitForExit(5000))
+            Program.Kill()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LoadedProgramShowsAddressesAndBytes()
         Load("      *= $0600", "START LDX #$03", "LOOP  LDA TABLE,X", "      DEX", "      BNE LOOP",
              "      JMP DONE", "TABLE .BYTE ""AB"",1", "DONE  RTS")
