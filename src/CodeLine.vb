@@ -148,7 +148,7 @@ Public Class CodeLine
     End Function
 
     ''' <summary>
-    ''' Resets the kind flags, the error, hex code, comment and the referenced equates so a
+    ''' Resets the kind flags, the label, the error, hex code, comment and the referenced equates so a
     ''' recompile keeps no state from the previous text. On success mCodeLine is rewritten into the
     ''' aligned listing form.
     ''' </summary>
@@ -164,6 +164,7 @@ Public Class CodeLine
         mIsOrigin = False
         mIsImplied = False
         mIsComment = False
+        mLabelName = ""
         mErrorMessage = ""
         mHexCode = ""
         mComment = ""

@@ -113,6 +113,7 @@ Partial Class frmMain
         '
         Me.colAddress.HeaderText = "Address"
         Me.colAddress.Name = "colAddress"
+        Me.colAddress.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
         Me.colAddress.ReadOnly = True
         Me.colAddress.Width = 60
         '
@@ -121,6 +122,7 @@ Partial Class frmMain
         Me.colCode.DefaultCellStyle.Font = New System.Drawing.Font("Courier New", 9.0!)
         Me.colCode.HeaderText = "Code"
         Me.colCode.Name = "colCode"
+        Me.colCode.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
         Me.colCode.Width = 480
         '
         'colHex
@@ -128,6 +130,7 @@ Partial Class frmMain
         Me.colHex.DefaultCellStyle.Font = New System.Drawing.Font("Courier New", 9.0!)
         Me.colHex.HeaderText = "Hex"
         Me.colHex.Name = "colHex"
+        Me.colHex.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
         Me.colHex.ReadOnly = True
         Me.colHex.Width = 140
         '
@@ -135,6 +138,7 @@ Partial Class frmMain
         '
         Me.colError.HeaderText = "Error"
         Me.colError.Name = "colError"
+        Me.colError.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
         Me.colError.ReadOnly = True
         Me.colError.Width = 240
         '

@@ -92,7 +92,7 @@ Public Class frmMain
     ''' <summary>
     ''' A line's address follows from the line before it, and a label may be used above the line
     ''' that defines it, so the lines are compiled in order, pass after pass, until no line's
-    ''' address or hex changes. Then every row shows what its line gives.
+    ''' address, hex or label changes. Then every row shows what its line gives.
     ''' </summary>
     Private Sub CompileProgram()
         Dim Changed As Boolean = True
@@ -103,8 +103,9 @@ Public Class frmMain
                 With Lines(Row)
                     Dim OldAddress As Integer = .LineAddress
                     Dim OldHex As String = .HexCode
+                    Dim OldLable As String = .Lable
                     .CompileLine()
-                    If .LineAddress <> OldAddress Or .HexCode <> OldHex Then Changed = True
+                    If .LineAddress <> OldAddress Or .HexCode <> OldHex Or .Lable <> OldLable Then Changed = True
                 End With
             Next
         Next

@@ -73,6 +73,18 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub ALabelRenamedOrCommentedOutNoLongerResolves()
+        Load("      *= $0600", "      JMP DONE", "DONE  RTS")
+        Type(2, "EXIT  RTS")
+        Assert.Equal({"", "mAddress error"}, {Hex(1), Main.dgvCode(3, 1).Value})
+        Type(2, "DONE  RTS")
+        Assert.Equal("4C 03 06", Hex(1))
+        Type(2, "; DONE RTS")
+        Type(3, "      NOP")
+        Assert.Equal({"", "mAddress error"}, {Hex(1), Main.dgvCode(3, 1).Value})
+    End Sub
+
+    <Fact>
     Public Sub FormulasUseLabelsAndVBScriptOperators()
         Load("      *= $1234", "      LDA #LSB HERE", "      LDX #MSB HERE", "      LDY #(HERE - $1230) \ 2",
              "HERE  BNE HERE +")
