@@ -317,6 +317,7 @@ Public Class CodeLine
                         End If
                     Else
                         mErrorMessage = "The * operator must include a '=' and an Address"
+                        Return False
                     End If
 
                     mCodeLine = "* = " & Me.Address
@@ -356,7 +357,7 @@ Public Class CodeLine
 
                                     If mAddress.Substring(p1, 1) = """" Then
                                         VString = 1
-                                        Do While mAddress.Substring(p1 + VString, 1) <> """"
+                                        Do While p1 + VString >= mAddress.Length OrElse mAddress.Substring(p1 + VString, 1) <> """"
                                             VString = VString + 1
                                             If p1 + VString >= mAddress.Length Then
                                                 mErrorMessage = "Cannot find the end of a quote enclosed string"
@@ -418,6 +419,7 @@ Public Class CodeLine
                                             HexCode += Hex2((Address - ValueOffset) And &HFF) & " "
                                         Else
                                             mErrorMessage = AddressList(p1) & " is not a legal BYTE definition"
+                                            Return False
                                         End If
                                     Else
                                         mErrorMessage = AddressList(p1) & " is not a legal BYTE definition"
@@ -568,9 +570,9 @@ Public Class CodeLine
                             End If
                             If objOPC.Relative.IsAllowed Then
                                 ' Branch offsets count from the byte after the two-byte
-                                ' instruction. A line at $0600 branching to $0610 gives 16 - 2 =
-                                ' 14 ($0E). A line at $0610 branching back to $0600 gives 255 - 17
-                                ' = 238 ($EE), which is -18.
+                                ' instruction and must lie in -128..127. A line at $0600 branching
+                                ' to $0610 gives 16 - 2 = 14 ($0E). A line at $0610 branching back
+                                ' to $0600 gives -(16 + 2) = -18 ($EE).
                                 If ParseAddressFormula(mAddress, Address) Then
                                     ' The offset needs this line's own address; -1 means it is not
                                     ' known yet.
@@ -588,13 +590,13 @@ Public Class CodeLine
                                             '
                                             ' A negative (backwards) relative mAddress
                                             '
-                                            Address = 255 - (mIntLineAddress - Address + 1)
+                                            Address = -(mIntLineAddress - Address + 2)
                                         End If
                                         '
                                         ' We now have a negative or a positive relative number
                                         ' translate it into HEX. 
-                                        If Address <= 255 Then
-                                            mHexCode = objOPC.Relative.OpCode & " " & Hex2(IIf(Address < 0, (255 - (127 + Address)), Address))
+                                        If Address >= -128 And Address <= 127 Then
+                                            mHexCode = objOPC.Relative.OpCode & " " & Hex2(Address And &HFF)
                                         Else
                                             mErrorMessage = "Relative mAddress outside +/-127 range"
                                             Return False
@@ -657,12 +659,16 @@ Public Class CodeLine
                                         Return False
                                     End If
                                 ElseIf mAddress Like "(*)" And objOPC.Indirect.IsAllowed Then
+                                    ' The pointer is always two bytes, so "($80)" gives "6C 80 00".
                                     If ParseAddressFormula(mAddress.Substring(1, mAddress.Length - 2), Address) Then
                                         If Address <= 255 Then
-                                            mHexCode = objOPC.Zero_Page.OpCode & " " & Hex2(Address) & "00"
+                                            mHexCode = objOPC.Indirect.OpCode & " " & Hex2(Address) & " 00"
                                         Else
-                                            mHexCode = objOPC.Absolute.OpCode & " " & Hex2(Address And &HFF) & " " & Hex2(Address \ 256)
+                                            mHexCode = objOPC.Indirect.OpCode & " " & Hex2(Address And &HFF) & " " & Hex2(Address \ 256)
                                         End If
+                                    Else
+                                        mErrorMessage = "Invalid indirect mAddress"
+                                        Return False
                                     End If
                                     Exit For
                                 End If
@@ -949,7 +955,7 @@ Public Class CodeLine
                             ReferencedEquates.Add(Value.ToUpper)
                             ' The stored equate address is read as hex digits.
                             Value = "&H" & foo.Address
-                            If IntValue < 0 Or IntValue > 65535 Then
+                            If CLng(Value) < 0 Or CLng(Value) > 65535 Then
                                 mErrorMessage = " - Address must be between 0 and 65535 ($FFFF)"
                                 IsLegalAddress = False
                                 GoTo Exit_Function

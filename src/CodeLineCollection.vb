@@ -41,9 +41,9 @@ Public Class CodeLineCollection
     ''' </summary>
     Public Sub RequestEquateAddress(ByRef CheckName As Object, ByRef Address As Object)
         For Each Equate As clsEquate In Equates
-            ' After a match, CheckName holds the message text, so the remaining equates compare
-            ' against that text and the first match wins. Address is never written here.
-            If CheckName = Equate.Name Then CheckName = "Defined as {" & Equate.Address & "} in file: " & Equate.Source
+            ' After a match, CheckName holds the message text and Address the equate's hex digits,
+            ' so the remaining equates compare against that text and the first match wins.
+            If CheckName = Equate.Name Then Address = Equate.Address : CheckName = "Defined as {" & Equate.Address & "} in file: " & Equate.Source
         Next
     End Sub
 
@@ -614,6 +614,7 @@ Public Class CodeLineCollection
                     Case "JMP"
                         With Op
                             .Absolute.OpCode = "4C"
+                            .Indirect.OpCode = "6C"
                         End With
                     Case "JSR"
                         With Op
