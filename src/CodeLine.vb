@@ -112,8 +112,8 @@ Public Class CodeLine
     ''' </summary>
     Public Function ReferencesEquate(EquateName As String) As Boolean
         If ReferencedEquates.Count = 0 Then Return False
-        For Each foo In ReferencedEquates
-            If foo = EquateName Then Return True
+        For Each Referenced In ReferencedEquates
+            If Referenced = EquateName Then Return True
         Next
         Return False
     End Function
@@ -228,24 +228,24 @@ Public Class CodeLine
                     mErrorMessage = "'" & mLabelName & "' is a reserved word and cannot be used as a label"
                     Return False                    ' Error: Reserved name
             End Select
-            Dim e1, e2 As String
+            Dim CheckName, CheckAddress As String
 
             '
             ' Is the lable already in the Equates list
-            e1 = mLabelName : e2 = "-1"
-            Parent.RequestEquateAddress(e1, e2)
-            If e1 <> mLabelName Then
-                mErrorMessage = "'" & mLabelName & "' Already exists: " & e1
+            CheckName = mLabelName : CheckAddress = "-1"
+            Parent.RequestEquateAddress(CheckName, CheckAddress)
+            If CheckName <> mLabelName Then
+                mErrorMessage = "'" & mLabelName & "' Already exists: " & CheckName
                 Return False                    ' Error: Already in Equates
             End If
 
             '
             ' Is the lable already in the Lables list (proceding the current line))
-            e1 = mLabelName : e2 = "-1"
-            ' A True result means the name is already taken; the text left in e1 goes into the
-            ' message.
-            If Parent.RequestLabelAddress(e1, e2, Me) Then
-                mErrorMessage = "'" & mLabelName & "' Already exists: " & e1
+            CheckName = mLabelName : CheckAddress = "-1"
+            ' A True result means the name is already taken; the text left in CheckName goes into
+            ' the message.
+            If Parent.RequestLabelAddress(CheckName, CheckAddress, Me) Then
+                mErrorMessage = "'" & mLabelName & "' Already exists: " & CheckName
                 Return False                    ' Error: Already in Labels List
             End If
 
@@ -329,9 +329,8 @@ Public Class CodeLine
                     Dim HexCode As String = ""
                     Dim AddressList() As String
                     Dim SpacePos As Integer
-                    Dim bResult As Boolean
-                    Dim Iiter As Integer
-                    Dim VString As Integer
+                    Dim CharIndex As Integer
+                    Dim ItemLength As Integer
                     '
                     ' Isolate the directive OPCode
                     '
@@ -356,10 +355,10 @@ Public Class CodeLine
                                     If mAddress.Substring(p1, 1) = " " Or mAddress.Substring(p1, 1) = "," Then Continue For
 
                                     If mAddress.Substring(p1, 1) = """" Then
-                                        VString = 1
-                                        Do While p1 + VString >= mAddress.Length OrElse mAddress.Substring(p1 + VString, 1) <> """"
-                                            VString = VString + 1
-                                            If p1 + VString >= mAddress.Length Then
+                                        ItemLength = 1
+                                        Do While p1 + ItemLength >= mAddress.Length OrElse mAddress.Substring(p1 + ItemLength, 1) <> """"
+                                            ItemLength = ItemLength + 1
+                                            If p1 + ItemLength >= mAddress.Length Then
                                                 mErrorMessage = "Cannot find the end of a quote enclosed string"
                                                 Return False
                                             End If
@@ -368,41 +367,40 @@ Public Class CodeLine
                                         '
                                         ' Process the string
                                         '
-                                        For Iiter = p1 + 1 To p1 + VString - 1
+                                        For CharIndex = p1 + 1 To p1 + ItemLength - 1
                                             ' Each character between the quotes becomes one byte,
                                             ' so "AB" under .BYTE gives "41 42".
-                                            HexCode += Hex2((Asc(mAddress.Substring(Iiter, 1)) - ValueOffset) And &HFF) & " "
+                                            HexCode += Hex2((Asc(mAddress.Substring(CharIndex, 1)) - ValueOffset) And &HFF) & " "
                                         Next
-                                        p1 += (VString + 1)
+                                        p1 += (ItemLength + 1)
                                     Else
-                                        VString = 1
+                                        ItemLength = 1
                                         ' Finds where an unquoted item ends, at the next comma or
-                                        ' at the end of the operand; VString is its length, without
-                                        ' the comma.
-                                        Do While mAddress.Substring(p1 + VString - 1, 1) <> ","
-                                            VString += 1
-                                            If p1 + VString > mAddress.Length Then
-                                                VString -= 1
+                                        ' at the end of the operand; ItemLength is its length,
+                                        ' without the comma.
+                                        Do While mAddress.Substring(p1 + ItemLength - 1, 1) <> ","
+                                            ItemLength += 1
+                                            If p1 + ItemLength > mAddress.Length Then
+                                                ItemLength -= 1
                                                 Exit Do
                                             End If
                                         Loop
-                                        If mAddress.Substring(p1 + VString - 1, 1) = "," Then VString -= 1
+                                        If mAddress.Substring(p1 + ItemLength - 1, 1) = "," Then ItemLength -= 1
                                         '
                                         ' Process the string/value
                                         '
-                                        bResult = ParseAddressFormula(mAddress.Substring(p1, VString), Address)
-                                        If bResult Then
+                                        If ParseAddressFormula(mAddress.Substring(p1, ItemLength), Address) Then
                                             If Address <= 255 Then
                                                 HexCode += Hex2((Address - ValueOffset) And &HFF) & " "
                                             Else
-                                                mErrorMessage = mAddress.Substring(p1, VString) & " is not a legal BYTE value:" & vbCrLf & "The byte value must be beween 0 and 255)"
+                                                mErrorMessage = mAddress.Substring(p1, ItemLength) & " is not a legal BYTE value:" & vbCrLf & "The byte value must be beween 0 and 255)"
                                                 Return False
                                             End If
                                         Else
-                                            mErrorMessage = mAddress.Substring(p1, VString) & " is not a legal BYTE definition"
+                                            mErrorMessage = mAddress.Substring(p1, ItemLength) & " is not a legal BYTE definition"
                                             Return False
                                         End If
-                                        p1 += VString                 ' on to the comma, which Next passes
+                                        p1 += ItemLength                 ' on to the comma, which Next passes
                                     End If
                                 Next
                             Else
@@ -413,8 +411,7 @@ Public Class CodeLine
                                 AddressList = Split(mAddress, ",")
                                 For p1 = LBound(AddressList) To UBound(AddressList)
 
-                                    bResult = ParseAddressFormula(AddressList(p1), Address)
-                                    If bResult Then
+                                    If ParseAddressFormula(AddressList(p1), Address) Then
                                         If Address <= 255 Then
                                             HexCode += Hex2((Address - ValueOffset) And &HFF) & " "
                                         Else
@@ -714,7 +711,7 @@ Public Class CodeLine
                                                 mHexCode = objOPC.Immediate.OpCode & " " & Hex2(Address)
                                                 ' Short operands are padded to 16 characters so the
                                                 ' listing columns line up.
-                                                If mAddress.Length < LABLE_LEN_MAX Then mAddress = mAddress.ToString & Space(LABLE_LEN_MAX - mAddress.Length)
+                                                If mAddress.Length < LABLE_LEN_MAX Then mAddress = mAddress & Space(LABLE_LEN_MAX - mAddress.Length)
                                             End If
                                             Exit For
                                         Else
@@ -805,7 +802,7 @@ Public Class CodeLine
     ''' truncated with Int.
     ''' </summary>
     Private Function ParseAddressFormula(Formula As String, ByRef intValue As Integer) As Boolean
-        Dim foo As String
+        Dim Token As String
 
         Dim sc As New MSScriptControl.ScriptControl()
         ' Surrounds each operator with spaces so Split separates it: "$10+2" becomes "$10 + 2".
@@ -820,8 +817,8 @@ Public Class CodeLine
             ' A single token is resolved directly, without the script engine.
             If UBound(flist) > 0 Then
                 For p = LBound(flist) To UBound(flist)
-                    foo = flist(p).Trim
-                    Select Case foo
+                    Token = flist(p).Trim
+                    Select Case Token
                         Case "AND", "OR", "NOT", "+", "-", "(", "*", "/", ")", "\"
                         ' "LSB n" becomes "255 AND n", a bitwise mask: LSB $1234 is 4660 AND 255 =
                         ' 52 ($34).
@@ -950,11 +947,11 @@ Public Class CodeLine
                 Else
                     ' Names match case-insensitively. A match is recorded so ReferencesEquate can
                     ' find the lines that depend on this equate.
-                    For Each foo In Parent.Equates
-                        If foo.Name.ToUpper = Value.ToUpper Then
+                    For Each Equate In Parent.Equates
+                        If Equate.Name.ToUpper = Value.ToUpper Then
                             ReferencedEquates.Add(Value.ToUpper)
                             ' The stored equate address is read as hex digits.
-                            Value = "&H" & foo.Address
+                            Value = "&H" & Equate.Address
                             If CLng(Value) < 0 Or CLng(Value) > 65535 Then
                                 mErrorMessage = " - Address must be between 0 and 65535 ($FFFF)"
                                 IsLegalAddress = False
@@ -966,10 +963,10 @@ Public Class CodeLine
                             End If
                         End If
                     Next
-                    Dim foo1 As String = Value
+                    Dim LabelName As String = Value
                     ' Names that are not equates are looked up as labels; with no match the
                     ' function falls through and returns False.
-                    If Parent.RequestLabelAddress(foo1, IntValue, Nothing) Then Return True
+                    If Parent.RequestLabelAddress(LabelName, IntValue, Nothing) Then Return True
                 End If
         End Select
         '
