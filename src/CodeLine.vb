@@ -569,7 +569,7 @@ Public Class CodeLine
                                 ' Branch offsets count from the byte after the two-byte
                                 ' instruction and must lie in -128..127. A line at $0600 branching
                                 ' to $0610 gives 16 - 2 = 14 ($0E). A line at $0610 branching back
-                                ' to $0600 gives -(16 + 2) = -18 ($EE).
+                                ' to $0600 gives -16 - 2 = -18 ($EE).
                                 If ParseAddressFormula(mAddress, Address) Then
                                     ' The offset needs this line's own address; -1 means it is not
                                     ' known yet.
@@ -578,17 +578,7 @@ Public Class CodeLine
                                         '
                                         ' Take the difference between the current address and the objective address
                                         '
-                                        If Address > mIntLineAddress Then
-                                            '
-                                            ' A positive (forwards) relative mAddress
-                                            '
-                                            Address = Address - mIntLineAddress - 2
-                                        Else
-                                            '
-                                            ' A negative (backwards) relative mAddress
-                                            '
-                                            Address = -(mIntLineAddress - Address + 2)
-                                        End If
+                                        Address = Address - mIntLineAddress - 2
                                         '
                                         ' We now have a negative or a positive relative number
                                         ' translate it into HEX. 
